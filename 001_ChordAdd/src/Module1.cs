@@ -139,8 +139,9 @@ namespace ChordAdd {
                         ChordsText.WriteLine(rest[j4]);
                     }
                 }
-                // rest[i4] is the slot after the last line that was read, so this writes nothing.
-                ChordsText.Write(rest[i4]);
+                // rest[i4] is the slot after the last line that was read, so this writes nothing;
+                // after 4097 lines there is no such slot.
+                if (i4 < rest.Length) ChordsText.Write(rest[i4]);
                 // The roots follow the ChordType indices, each one semitone above the last, so
                 // ChordType[k] is the chord on OtherLang[k]. The naturals carry an "n" suffix, so
                 // every root is two characters long.

@@ -16,9 +16,10 @@ namespace ChordAdd.Tests {
         public void Dispose() => Directory.Delete(dir, true);
 
         // Runs ChordAdd.exe under Mono in a pseudo-terminal (util-linux script) in the test's folder,
-        // whose chords.txt holds two entries, writing each answer once its prompt has shown.
+        // whose chords.txt holds two entries unless the test wrote its own, writing each answer once
+        // its prompt has shown.
         void Run(params string[] promptsAndAnswers) {
-            File.WriteAllBytes(Path.Combine(dir, "chords.txt"), OldFile);
+            if (!File.Exists(Path.Combine(dir, "chords.txt"))) File.WriteAllBytes(Path.Combine(dir, "chords.txt"), OldFile);
             var psi = new ProcessStartInfo("script", "-qec \"mono '" + Path.Combine(AppContext.BaseDirectory, "ChordAdd.exe") + "'\" /dev/null") {
                 WorkingDirectory = dir, RedirectStandardInput = true, RedirectStandardOutput = true, StandardOutputEncoding = Encoding.UTF8,
             };
@@ -64,6 +65,15 @@ namespace ChordAdd.Tests {
             Assert.Equal("145,CnM", lines[3]);
             Assert.Equal("2120,HnM", lines[14]);
             Assert.Equal(OldFile, File.ReadAllBytes(Path.Combine(dir, "chords.bak")));
+        }
+
+        [Fact]
+        public void AddsTheChordToAFileOf4097Lines() {
+            File.WriteAllText(Path.Combine(dir, "chords.txt"), "0\r\n" + string.Concat(Enumerable.Repeat("x\r\n", 4097)), Encoding.Unicode);
+            AddChord("C", "M");
+            string[] lines = ChordsTxt();
+            Assert.Equal(1 + 4097 + 12, lines.Length);
+            Assert.Equal("1,CnM", lines[4098]);
         }
 
         [Theory]

@@ -151,6 +151,7 @@ Partial Public Class Window1
 
     Private Sub Window_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         MainWindow.chwin_disp = False
+        Timer.Stop()
     End Sub
 
 End Class
