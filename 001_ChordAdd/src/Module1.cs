@@ -8,7 +8,6 @@ namespace ChordAdd {
         private static string chstr;
         private static global::System.IO.StreamReader chordstxt_read = new StreamReader("chords.txt", System.Text.Encoding.Unicode);
         private static string[] rest = new string[4097];
-            [global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoOptimization | global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             [global::System.STAThread()]
             public static void Main() {
                 // The first line of the file is the number of chord entries; the lines after it
