@@ -14,13 +14,12 @@ namespace ChordAdd {
                 // are kept as they are.
                 ch_types = global::Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(chordstxt_read.ReadLine());
 
-                int j4;
-                int i4 = 0;
+                int rest_count = 0;
                 // The file may hold at most 4097 lines after the count; reading one more throws
                 // IndexOutOfRangeException.
                 while ((!chordstxt_read.EndOfStream)) {
-                    rest[i4] = chordstxt_read.ReadLine();
-                    i4 = checked(i4 + 1);
+                    rest[rest_count] = chordstxt_read.ReadLine();
+                    rest_count = checked(rest_count + 1);
                 }
                 chordstxt_read.Close();
 
@@ -33,8 +32,8 @@ namespace ChordAdd {
             bool[] Selected;
             string[] Actual_Show;
             int f;
-                System.ConsoleKeyInfo fd = System.Console.ReadKey();
-                if (fd.Key == ConsoleKey.N) {
+                System.ConsoleKeyInfo answer = System.Console.ReadKey();
+                if (answer.Key == ConsoleKey.N) {
                     System.Console.WriteLine();
                     System.Console.WriteLine("Нажмите любую клавишу для выхода...");
                     System.Console.ReadLine();
@@ -51,21 +50,15 @@ namespace ChordAdd {
                 Actual_Show = chstr.Split(',');
 
                 checked {
-                    int h = Actual_Show.Length - 1;
-
-                    for (f = 0; f <= h; f++)
+                    for (f = 0; f < Actual_Show.Length; f++)
                         Actual_Show[f] = Actual_Show[f].Trim(' ');
                 }
                 Chord_Notes = new Microsoft.VisualBasic.Collection();
 
-                Array li = Actual_Show;
-                int i;
-
-                for (i = 0; i < li.Length; i++) {
-                    string li_it = (string)li.GetValue(i);
+                foreach (string note in Actual_Show) {
                     // Each note name is used as its own key, so entering the same name twice
                     // throws on Add.
-                    Chord_Notes.Add(li_it, li_it, null, null);
+                    Chord_Notes.Add(note, note, null, null);
                 }
                 Actual_Show = new string[] { "До", "До-диез/Ре-бемоль", "Ре", "Ре-диез/Ми-бемоль", "Ми", "Фа", "Фа-диез/Соль-бемоль", "Соль", "Соль-диез/Ля-бемоль", "Ля", "Ля-диез/Си-бемоль", "Си" };
                 Selected = new bool[13];
@@ -133,14 +126,13 @@ namespace ChordAdd {
                 int b2;
 
                 checked {
-                    int j5 = i4 - 1;
-                    for (j4 = 0; j4 <= j5; j4++) {
-                        ChordsText.WriteLine(rest[j4]);
+                    for (int j = 0; j < rest_count; j++) {
+                        ChordsText.WriteLine(rest[j]);
                     }
                 }
-                // rest[i4] is the slot after the last line that was read, so this writes nothing;
+                // rest[rest_count] is the slot after the last line that was read, so this writes nothing;
                 // after 4097 lines there is no such slot.
-                if (i4 < rest.Length) ChordsText.Write(rest[i4]);
+                if (rest_count < rest.Length) ChordsText.Write(rest[rest_count]);
                 // The roots follow the ChordType indices, each one semitone above the last, so
                 // ChordType[k] is the chord on OtherLang[k]. The naturals carry an "n" suffix, so
                 // every root is two characters long.
