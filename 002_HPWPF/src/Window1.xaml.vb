@@ -63,62 +63,50 @@ Partial Public Class Window1
                 mycolor.R = 255
                 mycolor.G = &H66
                 mycolor.B = &H66
-                Exit Select
             Case 1
                 mycolor.R = 255
                 mycolor.G = &HB2
                 mycolor.B = &H66
-                Exit Select
             Case 2
                 mycolor.R = 255
                 mycolor.G = 255
                 mycolor.B = &H66
-                Exit Select
             Case 3
                 mycolor.R = &HB3
                 mycolor.G = 255
                 mycolor.B = &H66
-                Exit Select
             Case 4
                 mycolor.R = &H66
                 mycolor.G = 255
                 mycolor.B = &H66
-                Exit Select
             Case 5
                 mycolor.R = &H66
                 mycolor.G = 255
                 mycolor.B = &HB3
-                Exit Select
             Case 6
                 mycolor.R = &H66
                 mycolor.G = 255
                 mycolor.B = 255
-                Exit Select
             Case 7
                 mycolor.R = &H66
                 mycolor.G = &HB3
                 mycolor.B = 255
-                Exit Select
             Case 8
                 mycolor.R = &H66
                 mycolor.G = &H66
                 mycolor.B = 255
-                Exit Select
             Case 9
                 mycolor.R = &HB3
                 mycolor.G = &H66
                 mycolor.B = 255
-                Exit Select
             Case 10
                 mycolor.R = 255
                 mycolor.G = &H66
                 mycolor.B = 255
-                Exit Select
             Case 11
                 mycolor.R = 255
                 mycolor.G = &H66
                 mycolor.B = &HB2
-                Exit Select
             Case 12 ' unknown name
                 mycolor.R = 255
                 mycolor.G = 255
